@@ -1,0 +1,106 @@
+Imports System.Web
+Imports System.Web.Profile
+Imports System.Web.Security
+Imports System.Xml
+Imports System.IO
+
+Public Class MobileChangePassword
+    Inherits System.Web.UI.UserControl
+
+    Protected WithEvents Label_ChangePWD As System.Web.UI.WebControls.Label
+    Protected WithEvents CurrentPasswordLabel As System.Web.UI.WebControls.Label
+    Protected WithEvents CurrentPassword As System.Web.UI.WebControls.TextBox
+    Protected WithEvents CurrentPasswordRequired As System.Web.UI.WebControls.RequiredFieldValidator
+    Protected WithEvents NewPasswordLabel As System.Web.UI.WebControls.Label
+    Protected WithEvents NewPassword As System.Web.UI.WebControls.TextBox
+    Protected WithEvents NewPasswordRequired As System.Web.UI.WebControls.RequiredFieldValidator
+    Protected WithEvents ConfirmNewPasswordLabel As System.Web.UI.WebControls.Label
+    Protected WithEvents ConfirmNewPassword As System.Web.UI.WebControls.TextBox
+    Protected WithEvents ConfirmNewPasswordRequired As System.Web.UI.WebControls.RequiredFieldValidator
+    Protected WithEvents NewPasswordCompare As System.Web.UI.WebControls.CompareValidator
+    Protected WithEvents CustomValidator1 As System.Web.UI.WebControls.CustomValidator
+    Protected WithEvents ChangePasswordPushButton As System.Web.UI.WebControls.Button
+    Protected WithEvents CancelPushButton As System.Web.UI.WebControls.Button
+
+    ' *** Perform the actual update of the password in the account store.
+    Protected Sub ChangePassword1_ChangedPassword(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChangePasswordPushButton.Click
+        Dim m_Users As XmlDocument = New XmlDocument()
+        Dim m_root As XmlElement
+        Dim m_FileFullPath As String
+        Dim xmlWr As XmlTextWriter = Nothing
+        Dim nodeNo As Integer
+
+        m_FileFullPath = Request.PhysicalApplicationPath + Application("UsersDataFile")
+
+        Page.Validate()
+        If Page.IsValid = False Then
+            ' Exit if Page is not valid
+            Exit Sub
+        End If
+
+        Try
+            ' Load user data file
+            m_Users.XmlResolver = Nothing
+            m_Users.Load(m_FileFullPath)
+            m_root = m_Users.DocumentElement
+            If m_root.HasChildNodes = True Then
+                For nodeNo = 0 To m_root.ChildNodes.Count - 1
+                    If m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserNameAttribute")).Value = HttpContext.Current.User.Identity.Name Then
+                        ' User name Found, update password
+                        m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserPWDAttribute")).Value = FormsAuthentication.HashPasswordForStoringInConfigFile(NewPassword.Text, Application("PasswordFormat"))
+                        Exit For
+                    End If
+                Next
+            End If
+            m_Users.PreserveWhitespace = True
+            xmlWr = New XmlTextWriter(m_FileFullPath, System.Text.Encoding.UTF8)
+            xmlWr.Formatting = Formatting.Indented
+
+            m_Users.WriteTo(xmlWr)
+            xmlWr.Close()
+
+        Catch ex As Exception
+            CustomValidator1.Text = ex.Message
+        Finally
+            If xmlWr IsNot Nothing Then
+                xmlWr.Close()
+            End If
+        End Try
+    End Sub
+
+    ' *** Verify Current password - Responsible for "Current Password" ServerValidate event
+    Sub CurrentPasswordValidate(ByVal source As Object, ByVal args As System.Web.UI.WebControls.ServerValidateEventArgs)
+        Dim m_Users As XmlDocument = New XmlDocument()
+        Dim m_root As XmlElement
+        Dim m_FileFullPath As String
+        Dim nodeNo As Integer
+
+        m_FileFullPath = Request.PhysicalApplicationPath + Application("UsersDataFile")
+
+        ' Setting IsValid result
+        args.IsValid = False
+
+        Try
+            ' Load user data file
+            m_Users.XmlResolver = Nothing
+            m_Users.Load(m_FileFullPath)
+            m_root = m_Users.DocumentElement
+            If m_root.HasChildNodes = True Then
+                For nodeNo = 0 To m_root.ChildNodes.Count - 1
+                    If m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserNameAttribute")).Value = HttpContext.Current.User.Identity.Name Then
+                        If m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserPWDAttribute")).Value = FormsAuthentication.HashPasswordForStoringInConfigFile(CurrentPassword.Text, Application("PasswordFormat")) Then
+                            ' Current password is OK
+                            args.IsValid = True
+                        Else
+                            args.IsValid = False
+                        End If
+                        Exit For
+                    End If
+                Next
+            End If
+        Catch ex As Exception
+            CustomValidator1.Text = ex.Message
+        End Try
+    End Sub
+
+End Class

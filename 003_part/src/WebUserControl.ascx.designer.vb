@@ -1,0 +1,129 @@
+Partial Public Class WebUserControl
+
+    '''<summary>
+    '''Label_ChangePWD control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Label_ChangePWD As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''CurrentPasswordLabel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CurrentPasswordLabel As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''CurrentPassword control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CurrentPassword As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''CurrentPasswordRequired control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CurrentPasswordRequired As Global.System.Web.UI.WebControls.RequiredFieldValidator
+
+    '''<summary>
+    '''NewPasswordLabel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents NewPasswordLabel As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''NewPassword control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents NewPassword As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''NewPasswordRequired control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents NewPasswordRequired As Global.System.Web.UI.WebControls.RequiredFieldValidator
+
+    '''<summary>
+    '''ConfirmNewPasswordLabel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ConfirmNewPasswordLabel As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''ConfirmNewPassword control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ConfirmNewPassword As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''ConfirmNewPasswordRequired control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ConfirmNewPasswordRequired As Global.System.Web.UI.WebControls.RequiredFieldValidator
+
+    '''<summary>
+    '''NewPasswordCompare control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents NewPasswordCompare As Global.System.Web.UI.WebControls.CompareValidator
+
+    '''<summary>
+    '''CustomValidator1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CustomValidator1 As Global.System.Web.UI.WebControls.CustomValidator
+
+    '''<summary>
+    '''ChangePasswordPushButton control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ChangePasswordPushButton As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''CancelPushButton control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CancelPushButton As Global.System.Web.UI.WebControls.Button
+
+End Class

@@ -1,0 +1,128 @@
+using System;
+using System.Drawing;
+using System.Runtime.InteropServices;
+using System.Drawing.Imaging;
+using UtilityClass;
+
+public partial class Preview : System.Web.UI.Page
+{
+    IntPtr LabelFilePtr;
+
+    [DllImport("LabelMan.dll", CallingConvention = CallingConvention.Cdecl)]
+    public static extern IntPtr lbread(byte[] FileName, int all);
+    [DllImport("LabelMan.dll", CallingConvention = CallingConvention.Cdecl)]
+    public static extern void lbfree(IntPtr fp);
+    [DllImport("FormatLib.dll", CallingConvention = CallingConvention.Cdecl)]
+    public static extern IntPtr readformat(byte[] FileName);
+    [DllImport("tsilbprv.dll", CallingConvention = CallingConvention.Cdecl)]
+    public static extern IntPtr MakeLabelPreview(IntPtr fp,bool iTest);
+    [DllImport("tsilbprv.dll", CallingConvention = CallingConvention.Cdecl)]
+    public static extern void SetFieldValue(IntPtr fp, byte[] FieldName, byte[] FieldValue);
+
+
+    protected void Page_Load(object sender, EventArgs e)
+    {
+    	bool            iTest = true;
+        Bitmap          bmp;
+        string          FormatName;
+        String          FileName_tmp;
+        byte[]          FileName;
+        int             i = 0;
+        bool            IsError = false;
+
+        if (!this.IsPostBack)
+        {
+            Utility.setDllImportPath();
+        }
+        FileName_tmp = Request.QueryString["fp"];
+        if (FileName_tmp == null)
+        {
+            FormatName = Request.QueryString["FormatName"];
+            if (FormatName == null)
+            {
+                return;
+            }
+            FileName = new byte[FormatName.Length + 1];
+            foreach (char c in FormatName)
+            {
+                FileName[i++] = Convert.ToByte(c);
+            }
+            FileName[i] = 0;
+            LabelFilePtr = lbread(FileName,1);
+        }
+        else
+        {
+            try
+            {
+                LabelFilePtr = (IntPtr)Convert.ToInt64(FileName_tmp);
+            }
+            catch (Exception)
+            {
+                throw;
+            }
+        }
+
+        if (LabelFilePtr != IntPtr.Zero)
+        {
+            if (Request.QueryString["Test"] == "True")
+            {
+                iTest = true;
+            }
+            else
+            {
+                iTest = false;
+            }
+            bmp = System.Drawing.Bitmap.FromHbitmap(MakeLabelPreview(LabelFilePtr,iTest));
+            if (FileName_tmp == null)
+            {
+                lbfree(LabelFilePtr);
+            }
+        }
+        else
+        {
+            bmp = new System.Drawing.Bitmap(Request.PhysicalApplicationPath + "\\Image\\errorPreview.JPG");
+            IsError = true;
+        }
+        Size PreviewSize = default(Size);
+        Size maxSize     = default(Size);
+            
+        String maxWidth     = Request.QueryString["Width"];
+        String maxHeigth    = Request.QueryString["Heigth"];
+
+        if (maxWidth == null)
+        {
+            maxSize.Width = 0;
+        }
+        else
+        {
+            maxSize.Width   = Convert.ToInt32(maxWidth);
+        }
+        if (maxHeigth == null)
+        {
+            maxSize.Height = 0;
+        }
+        else
+        {
+            maxSize.Height  = Convert.ToInt32(Request.QueryString["Heigth"]);
+        }
+        if((maxSize.Width == 0) || (maxSize.Height == 0))
+        {
+            bmp.Save(Response.OutputStream, ImageFormat.Gif);
+            Response.ContentType = "image/gif";
+            return;
+        }
+
+        Utility.calculatePreviewSize(ref PreviewSize,(uint)bmp.Width,(uint)bmp.Height,maxSize);
+		
+        Bitmap bttn = (Bitmap)bmp.GetThumbnailImage(PreviewSize.Width, PreviewSize.Height, null, IntPtr.Zero);
+        Response.ContentType = "image/gif";
+        if(!IsError)
+        {
+            bttn.Save(Response.OutputStream, ImageFormat.Gif);
+        }
+        else
+        {
+            bttn.Save(Response.OutputStream, ImageFormat.Jpeg);
+        }
+    }
+}
