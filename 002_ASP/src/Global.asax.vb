@@ -10,7 +10,7 @@ Imports System.Drawing
 Imports UtilityClass
 
 Namespace ASP
-Public Class global_asax
+Public Class Global_asax
     Inherits HttpApplication
     'NOTE: Global program usually used for declaring a variable is value which used on variety of program
     Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
@@ -71,6 +71,8 @@ Public Class global_asax
                     Exit Sub
                 Catch threadAbort As System.Threading.ThreadAbortException
                 End Try
+                ' Mono does not always raise the abort again at the end of the Catch.
+                Exit Sub
             End If
 
             ' GIC (Check Key)

@@ -980,7 +980,7 @@ Partial Class PrintLabel
         Dim ctrlMsgToUser As New TextBox
         Dim printRqtLabel As New Label
         Dim printerDropDown As New DropDownList
-        Dim objFeatureEnabled As New Briverix.Easylabel.Features.EasylabelFeatures(False)
+        Dim objFeatureEnabled As New Tharo.Easylabel.Features.EasylabelFeatures(False)
         Dim maxBatchOfPrinted As Int32
         Dim maxLabelsPerBatch As Int32
 

@@ -80,7 +80,7 @@ public partial class Preview : System.Web.UI.Page
         }
         else
         {
-            bmp = new System.Drawing.Bitmap(Request.PhysicalApplicationPath + "\\Image\\errorPreview.JPG");
+            bmp = new System.Drawing.Bitmap((Request.PhysicalApplicationPath + "\\Image\\errorPreview.JPG").Replace('\\', System.IO.Path.DirectorySeparatorChar));
             IsError = true;
         }
         Size PreviewSize = default(Size);

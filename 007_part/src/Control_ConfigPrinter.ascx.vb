@@ -125,7 +125,7 @@ Partial Class Admin_Control_ConfigPrinter
         ' file. For example, 5 installed with a quota of 3 stores the first 3.
         Dim xmlDoc As New XmlDocument
         Dim index As Integer = 0
-        Dim xnode_Printers As Xml.XmlNode
+        Dim xnode_Printers As System.Xml.XmlNode
         Dim removeBySize As Boolean = False
 
         Try
@@ -146,7 +146,7 @@ Partial Class Admin_Control_ConfigPrinter
                         Exit For
                     End If
 
-                    Dim xnode_Printer As Xml.XmlElement = xmlDoc.CreateElement("Selected_Printer")
+                    Dim xnode_Printer As System.Xml.XmlElement = xmlDoc.CreateElement("Selected_Printer")
 
                     ConfigedPrt.GetPrinterInfo(CUShort(i), prtInfo)
                     ListBox_SelectedPrinter.Items.Add(prtInfo.PrinterName)
@@ -281,13 +281,13 @@ Partial Class Admin_Control_ConfigPrinter
     ' Save Selected_Printer to Session["GenConfigFile"]
     Protected Sub saveSelectedPrinter(ByVal printerName As String)
 
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As New System.Xml.XmlDocument
 
         Try
             xmlDoc.Load(Request.PhysicalApplicationPath + Application("GenConfigFile"))
-            Dim xnode_Printers As Xml.XmlNode = xmlDoc.SelectSingleNode("//Selected_Printers")
+            Dim xnode_Printers As System.Xml.XmlNode = xmlDoc.SelectSingleNode("//Selected_Printers")
 
-            Dim xnode_Printer As Xml.XmlElement = xmlDoc.CreateElement("Selected_Printer")
+            Dim xnode_Printer As System.Xml.XmlElement = xmlDoc.CreateElement("Selected_Printer")
 
             xnode_Printer.InnerText = printerName
             xnode_Printers.AppendChild(xnode_Printer)
@@ -336,7 +336,7 @@ Partial Class Admin_Control_ConfigPrinter
 
 
             xmlDoc.Load(Request.PhysicalApplicationPath + Application("GenConfigFile"))
-            Dim xnode_Printers As Xml.XmlNode = xmlDoc.SelectSingleNode("//Selected_Printers")
+            Dim xnode_Printers As System.Xml.XmlNode = xmlDoc.SelectSingleNode("//Selected_Printers")
 
             If xnode_Printers.HasChildNodes Then
                 xnode_Printers.RemoveAll()

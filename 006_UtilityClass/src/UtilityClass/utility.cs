@@ -8,7 +8,6 @@ using System.Threading;
 using System.Runtime.InteropServices;
 using System.Drawing;
 using System.Drawing.Imaging;
-using LoadResource.Resources;
 using Microsoft.Win32;
 
 
@@ -80,6 +79,8 @@ namespace UtilityClass
                                                     ,Size previewConfigSize)
         {
             
+            // GDI+ gets the path as it is, so Windows separators are turned into this system's.
+            FMTIMagePath = FMTIMagePath.Replace('\\', Path.DirectorySeparatorChar);
             Size previewSize = new Size();
             Bitmap bmp=new Bitmap(160,240);
             IntPtr fp = IntPtr.Zero;
