@@ -50,7 +50,7 @@ CONF
 
 fastcgi-mono-server4 /applications=/:"$site" /socket=unix:"$run/fastcgi.sock" > "$run/fastcgi.log" 2>&1 &
 mono_pid=$!
-nginx -c "$run/nginx.conf" &
+PATH=$PATH:/usr/sbin nginx -e "$run/nginx/error.log" -c "$run/nginx.conf" &
 nginx_pid=$!
 trap 'kill $mono_pid $nginx_pid 2>/dev/null; wait' EXIT INT TERM
 echo "Serving $site on http://127.0.0.1:$port/ (run folder: $run)"
