@@ -6,7 +6,7 @@
 set -e
 port=${1:?usage: start.sh PORT [SITE]}
 repo=$(cd "$(dirname "$0")" && pwd)
-[ -n "$2" ] || dotnet build "$repo/site/App.vbproj" -v quiet
+[ -n "$2" ] || dotnet build "$repo/site/App.vbproj" -v quiet -nologo -clp:ErrorsOnly
 site=$(cd "${2:-$repo/site}" && pwd)
 run=${RUN:-$(mktemp -d)}
 
