@@ -21,8 +21,9 @@ Public Class Site
         Dim root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Folder = Path.Combine(root, "site")
         Run = Path.Combine(root, "run")
-        For Each file As String In Directory.GetFiles(Path.Combine(Repository, "site"), "*", SearchOption.AllDirectories)
-            Dim copy As String = Folder & file.Substring(Path.Combine(Repository, "site").Length)
+        Dim original As String = Path.Combine(Repository, "site")
+        For Each file As String In Directory.GetFiles(original, "*", SearchOption.AllDirectories)
+            Dim copy As String = Folder & file.Substring(original.Length)
             If Not copy.Contains("/obj/") Then
                 Directory.CreateDirectory(Path.GetDirectoryName(copy))
                 System.IO.File.Copy(file, copy)
