@@ -67,11 +67,13 @@ Public Class Global_asax
             'Check if easylabel have been installed on the OS
             If Utility.isEasyLabelInstalled() = False Then
                 Try
-                    Server.Transfer("EasyNotInstalled.aspx")
+                    Server.Transfer("~/EasyNotInstalled.aspx")
                     Exit Sub
                 Catch threadAbort As System.Threading.ThreadAbortException
                 End Try
-                ' Mono does not always raise the abort again at the end of the Catch.
+                ' Mono does not always raise the abort again at the end of the Catch, so the request
+                ' is completed here and the requested page does not run after the transfer.
+                CompleteRequest()
                 Exit Sub
             End If
 
@@ -82,9 +84,10 @@ Public Class Global_asax
 
             ' If allow printserver not valid
             If Not lsEasylabelFeatures.AllowNetPrintServer Then
-                ' Redirect ends the response by aborting the thread, so the session keys below
-                ' stay unset for this session.
-                Response.Redirect("NoKey.aspx")
+                ' CompleteRequest ends the request after the redirect, so the requested page does not
+                ' run, and the session keys below stay unset for this session.
+                Response.Redirect("~/NoKey.aspx", False)
+                CompleteRequest()
                 Exit Sub
             End If
 
@@ -154,7 +157,7 @@ Public Class Global_asax
             Utility.prepareFormatImage(Session("IMGType"), Session("Resource_Folder"), Request.PhysicalApplicationPath & "FormatImage\", imgSize)
 
         Catch ex As Exception
-            ' A ThreadAbortException from Server.Transfer or Response.Redirect is rethrown at the
+            ' A ThreadAbortException from Server.Transfer is rethrown at the
             ' end of every catch block, so it arrives here as well. It is skipped so that no
             ' message is written to the response.
             If (TypeOf (ex) Is Threading.ThreadAbortException) Then

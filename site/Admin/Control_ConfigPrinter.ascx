@@ -1,20 +1,4 @@
 <%@ Control Language="C#" Inherits="Admin_Control_ConfigPrinter" AutoEventWireup="false" %>
-<script type="text/javascript">
-    function printerList(name) { return document.querySelector('[id$="' + name + '"]'); }
-    // Keeps the selection within the licensed number of printers, counting those already selected.
-    function onClickPrinterList(max) {
-        var printers = printerList("ListBox_Printers");
-        var room = max - printerList("ListBox_SelectedPrinter").options.length;
-        var chosen = 0;
-        for (var i = 0; i < printers.options.length; i++)
-            if (printers.options[i].selected && chosen++ >= room)
-                printers.options[i].selected = false;
-        printerList("Button_Transfer").disabled = printers.selectedIndex < 0;
-    }
-    function onClickSelectedPrinters() {
-        printerList("Button_removePrt").disabled = printerList("ListBox_SelectedPrinter").selectedIndex < 0;
-    }
-</script>
 <h3><asp:Label ID="Label_Select" runat="server" Text="Printers the site may print to, at most:" />
 <asp:Label ID="Label_Number" runat="server" /></h3>
 <asp:Label ID="Label_Printers" runat="server" Text="Printers of this server" />

@@ -46,6 +46,19 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub NavImagesFollowTheSessionsLanguageAndFallBackToThePlainOnes()
+        File.Copy(server.File("Image/Printing.GIF"), server.File("Image/Printing_de-DE.GIF"), True)
+        File.Copy(server.File("Image/Help.GIF"), server.File("Image/Help_de-DE.GIF"), True)
+
+        Update("DropDownList_Culture=de-DE")
+        admin.Get("/Admin/help.aspx")
+
+        Assert.Contains("src=""../Image/Printing_de-DE.GIF""", admin.Html)
+        Assert.Contains("src=""../Image/Admin.GIF""", admin.Html)
+        Assert.Contains("src=""../Image/Help_de-DE.GIF""", admin.Html)
+    End Sub
+
+    <Fact>
     Public Sub EachInvalidFieldShowsItsMessageAndLeavesTheFileAsItWas()
         Dim before As String = File.ReadAllText(server.File("GeneralConfig.xml"))
         Dim cases As New Dictionary(Of String, String) From {

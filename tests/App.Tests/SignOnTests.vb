@@ -39,6 +39,21 @@ Public Class SignOnTests
     End Sub
 
     <Fact>
+    Public Sub HelpOpensToAnonymousUsersAndUsersWhileTheAdminPageStaysClosed()
+        AddUser(Browser.SignedIn(server, "Admin", "admin"), "gina", "gina1", "gina1")
+        Dim anonymous As New Browser(server)
+        anonymous.Get("/")
+
+        For Each visitor As Browser In {anonymous, Browser.SignedIn(server, "gina", "gina1")}
+            visitor.Get("/Admin/help.aspx")
+            Assert.EndsWith("/Admin/help.aspx", visitor.Url)
+            Assert.Contains("<h2>Help</h2>", visitor.Html)
+            visitor.Get("/Admin/Admin.aspx")
+            Assert.Contains("/Login.aspx?ReturnUrl=", visitor.Url)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AddsAUserWhoCanSignInAndRefusesBadEntries()
         Dim admin As Browser = Browser.SignedIn(server, "Admin", "admin")
 

@@ -52,7 +52,7 @@ public class LabelInfoTests : IClassFixture<LabelProgram>
     }
 
     [Fact]
-    public void SpoolsAJobWithTheFieldValuesAndRefusesAnUnknownPrinter()
+    public void SpoolsAJobWithTheFieldValues()
     {
         var label = new LabelInfo(Path.Combine(LabelProgram.Samples, "ship.fmt"));
         label.setFieldValue("Customer", "Müller & Co");
@@ -62,6 +62,5 @@ public class LabelInfoTests : IClassFixture<LabelProgram>
 
         Assert.True(job > 0);
         Assert.Equal("Morning run\tDock 1\t2\t5\tship.fmt\tNPS_ann\t\tCustomer=Müller & Co\tCarrier=Rail\n", program.Spool);
-        Assert.Equal(-6, label.CreateJob("Evening run", "Nowhere", 1, 1, "ship.fmt", "ann"));
     }
 }

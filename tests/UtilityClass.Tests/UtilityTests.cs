@@ -38,12 +38,10 @@ public class UtilityTests : IClassFixture<LabelProgram>
         Utility.prepareFormatImage("JPEG", formats, images, size);
         Utility.prepareFormatImage("Gif", formats, images, size);
 
-        var expected = new Size();
         using (var jpeg = Image.FromFile(images + "ship.JPEG"))
         using (var gif = Image.FromFile(images + "price.Gif"))
         {
-            Utility.calculatePreviewSize(ref expected, 400, 250, size);
-            Assert.Equal(expected, jpeg.Size);
+            Assert.Equal(new Size(179, 112), jpeg.Size);
             Assert.Equal(System.Drawing.Imaging.ImageFormat.Jpeg, jpeg.RawFormat);
             Assert.Equal(System.Drawing.Imaging.ImageFormat.Gif, gif.RawFormat);
         }
