@@ -11,13 +11,14 @@ site=$(cd "${2:-$repo/site}" && pwd)
 run=${RUN:-$(mktemp -d)}
 
 # The Windows parts: paths with backslashes, the registry entry that says where the label program
-# is installed (its stand-in), an event log kept as files, and Windows' name for the search path.
+# is installed (its stand-in; a 32-bit program's entry on the 64-bit Windows that stubs/win32
+# reports), an event log kept as files, and Windows' name for the search path.
 export MONO_IOMAP=all MONO_REGISTRY_PATH=$run/registry MONO_EVENTLOG_TYPE=local:$run/eventlog Path=$PATH
 # Mono unloads the site, sessions and the running request with it, as soon as any Web.config
 # changes; the Admin page rewrites User/Web.config within the request that fills the session.
 export MONO_MANAGED_WATCHER=disabled
 export LABEL_PROGRAM_HOME=$repo/stubs/labelprogram
-key="$MONO_REGISTRY_PATH/LocalMachine/software/microsoft/windows/currentversion/app paths/easy.exe"
+key="$MONO_REGISTRY_PATH/LocalMachine/software/wow6432node/microsoft/windows/currentversion/app paths/easy.exe"
 mkdir -p "$key" "$run/eventlog" "$run/nginx"
 printf '<values>\n<value name="Path"\ntype="string">%s</value>\n</values>\n' "$LABEL_PROGRAM_HOME" > "$key/values.xml"
 

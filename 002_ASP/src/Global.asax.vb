@@ -289,7 +289,7 @@ Public Class Global_asax
 
             If Not FormatImageDirectory Is Nothing Then
 
-                strFileNameOnly.Remove(strFileNameOnly.LastIndexOf("_"))
+                strFileNameOnly = strFileNameOnly.Remove(strFileNameOnly.LastIndexOf("_"))
 
                 strFileNameOnly = "*" + strFileNameOnly + "*.*"
 
@@ -322,7 +322,7 @@ Public Class Global_asax
         If blazeriPhone.IsMobileDevice Then
             myiPhone = True
         Else
-            useragent = Request.ServerVariables("HTTP_USER_AGENT")
+            useragent = If(Request.ServerVariables("HTTP_USER_AGENT"), "")
             ' Get mobile devices that return Palm profile (Blackberry Torch)
             If useragent.Contains("Palm") Then
                 myiPhone = True

@@ -38,6 +38,8 @@ Public Class MobileChangePassword
             Exit Sub
         End If
 
+        ' One change at a time reads and writes the user data file, so none is lost.
+        Application.Lock()
         Try
             ' Load user data file
             m_Users.XmlResolver = Nothing
@@ -61,10 +63,12 @@ Public Class MobileChangePassword
 
         Catch ex As Exception
             CustomValidator1.Text = ex.Message
+            CustomValidator1.IsValid = False
         Finally
             If xmlWr IsNot Nothing Then
                 xmlWr.Close()
             End If
+            Application.UnLock()
         End Try
     End Sub
 

@@ -17,6 +17,8 @@ Partial Class WebUserControl
         If Not Page.IsValid Then
             Return
         End If
+        ' One change at a time reads and writes the user data file, so none is lost.
+        Application.Lock()
         Try
             doc.Load(filename)
 
@@ -38,10 +40,12 @@ Partial Class WebUserControl
             writer.Close()
         Catch ex As Exception
             NewPasswordCompare.Text = ex.Message
+            NewPasswordCompare.IsValid = False
         Finally
             If writer IsNot Nothing Then
                 writer.Close()
             End If
+            Application.UnLock()
         End Try
     End Sub
 

@@ -24,8 +24,8 @@ Partial Class formatView
             Response.Write(" <h2 align=center> *** " & Label_DemoVersion.Text & " ***</h2>")
             Response.Write(Label_DemoMessage.Text)
         End If
-        ' With no Page parameter the first page is shown.
-        If Request.QueryString("Page") = Nothing Then
+        ' With no Page parameter, or one that is not a whole number, the first page is shown.
+        If Not Integer.TryParse(Request.QueryString("Page"), Nothing) Then
             currentPage = 1
         Else
             currentPage = Convert.ToInt32(Request.QueryString("Page"))
@@ -41,7 +41,8 @@ Partial Class formatView
         setupPreviousLink()
         setupNextLink()
         displayFormat()
-        buildFMTNameDropdownList()
+        ' On a postback the list keeps its items from view state.
+        If Not IsPostBack Then buildFMTNameDropdownList()
     End Sub
 
     Public Sub displayFormat()
@@ -64,8 +65,8 @@ Partial Class formatView
         End If
         Dim count As Integer
 
-        Try
-            For count = countStart To countEnd
+        For count = countStart To countEnd
+            Try
                 Dim value As String = allFolders(count)
                 Dim name As String = Path.GetFileName(value)
 
@@ -98,7 +99,7 @@ Partial Class formatView
 
                 iconLink.ToolTip = name
                 iconLink.Style.Item("clear") = "both"
-                iconLink.NavigateUrl = "PrintLabel.aspx?FileName=" + value
+                iconLink.NavigateUrl = "PrintLabel.aspx?FileName=" + Server.UrlEncode(value)
                 ' The name is lowercased first because Replace is case-sensitive, so "Ship.FMT"
                 ' with IMGType "png" maps to "ship.png".
                 Dim FullFileName As String = Request.PhysicalApplicationPath & "FormatImage\" & name.ToLower.Replace(".fmt", "." + Session("IMGType"))
@@ -121,7 +122,7 @@ Partial Class formatView
                 ' add text to link
                 Dim myTextLink As New HyperLink
                 myTextLink.Text = name
-                myTextLink.NavigateUrl = "PrintLabel.aspx?FileName=" + value
+                myTextLink.NavigateUrl = "PrintLabel.aspx?FileName=" + Server.UrlEncode(value)
                 MrPanel.Controls.Add(myTextLink)
 
                 MrPanel.Controls.Add(New LiteralControl("<br>"))
@@ -134,11 +135,11 @@ Partial Class formatView
                 MrPanel.Controls.Add(mylabel)
 
                 PlaceHolder1.Controls.Add(MrPanel)
-            Next
-        Catch ex As Exception
-            Response.Write(ex.Message)
-            Exit Sub
-        End Try
+            Catch ex As Exception
+                ' A format that fails is left out, and the page goes on with the next one.
+                Response.Write(ex.Message)
+            End Try
+        Next
     End Sub
     Protected Sub buildFMTNameDropdownList()
         Dim allFolders As String() = New String(1000) {}
@@ -158,12 +159,12 @@ Partial Class formatView
 
     End Sub
 
-    Protected Sub Button_FMTPrevierw_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button_FMTPrevierw.Click, Button_FMTPrevierw.Click
-        Dim selectedItem As String = DropDownList_Format.SelectedItem.Value
+    Protected Sub Button_FMTPrevierw_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button_FMTPrevierw.Click
+        Dim selectedItem As String = DropDownList_Format.SelectedValue
         If selectedItem <> Nothing Then
             ' Passing False lets the page finish its lifecycle instead of ending the response at
             ' once.
-            Response.Redirect("PrintLabel.aspx?FileName=" + selectedItem, False)
+            Response.Redirect("PrintLabel.aspx?FileName=" + Server.UrlEncode(selectedItem), False)
         End If
     End Sub
     Protected Sub addPagingControlToPage()

@@ -67,6 +67,7 @@ Partial Class PrintLabel
                     If Session("LabelInfo") Is Nothing Then
                         Response.Write("Page Session expired")
                         Response.Redirect("~/User/formatView.aspx", False)
+                        Return
                     End If
                     EZLabelInfo = CType(Session("LabelInfo"), LabelInfo)
                 End If
@@ -112,7 +113,7 @@ Partial Class PrintLabel
         Dim previewImage As New System.Web.UI.WebControls.Image
 
         previewImage.ID = PREVIEWPANELID
-        previewImage.ImageUrl = "printPreviewImage.aspx?FormatName=" + formatName + "&fp=" + Me.EZLabelInfo.LabelFilePtr.ToString + "&Test=" + isPreviewUpdate.ToString
+        previewImage.ImageUrl = "printPreviewImage.aspx?FormatName=" + Server.UrlEncode(formatName) + "&fp=" + Me.EZLabelInfo.LabelFilePtr.ToString + "&Test=" + isPreviewUpdate.ToString
 
         previewImage.BackColor = Color.Silver
         previewImage.BorderColor = Color.Black
@@ -508,7 +509,7 @@ Partial Class PrintLabel
         Dim nextFileSuffixIndex As UInteger
 
         nextFileSuffixIndex = Convert.ToUInt32(fileSuffix) + 1
-        Session("MobileTempPrevewFile") = uniqueName.Replace(fileSuffix, nextFileSuffixIndex.ToString)
+        Session("MobileTempPrevewFile") = uniqueName.Substring(0, uIndex + 1) + nextFileSuffixIndex.ToString
     End Sub
 
     Sub ShowOrHideCommandBtn_Click(ByVal sender As Object, ByVal e As EventArgs)

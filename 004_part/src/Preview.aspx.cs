@@ -3,6 +3,7 @@ using System.Drawing;
 using System.Runtime.InteropServices;
 using System.Drawing.Imaging;
 using UtilityClass;
+using LabelInformation;
 
 public partial class Preview : System.Web.UI.Page
 {
@@ -27,8 +28,9 @@ public partial class Preview : System.Web.UI.Page
         string          FormatName;
         String          FileName_tmp;
         byte[]          FileName;
-        int             i = 0;
         bool            IsError = false;
+        string[]        formats = new string[1000];
+        IntPtr          hbitmap;
 
         if (!this.IsPostBack)
         {
@@ -42,19 +44,21 @@ public partial class Preview : System.Web.UI.Page
             {
                 return;
             }
-            FileName = new byte[FormatName.Length + 1];
-            foreach (char c in FormatName)
-            {
-                FileName[i++] = Convert.ToByte(c);
-            }
-            FileName[i] = 0;
-            LabelFilePtr = lbread(FileName,1);
+            FileName = Utility.ConvertToByteArray(FormatName);
+            // Only a format of the session's format folders is read.
+            Utility.getFormatFilesFromDirectories((string)Session["allFolders"] ?? "", ref formats);
+            if (Array.IndexOf(formats, FormatName) >= 0)
+                LabelFilePtr = lbread(FileName,1);
         }
         else
         {
             try
             {
                 LabelFilePtr = (IntPtr)Convert.ToInt64(FileName_tmp);
+                // Only the handle of the label that this session's print page holds is used.
+                LabelInfo label = Session["LabelInfo"] as LabelInfo;
+                if (label == null || label.LabelFilePtr != LabelFilePtr)
+                    LabelFilePtr = IntPtr.Zero;
             }
             catch (Exception)
             {
@@ -72,7 +76,9 @@ public partial class Preview : System.Web.UI.Page
             {
                 iTest = false;
             }
-            bmp = System.Drawing.Bitmap.FromHbitmap(MakeLabelPreview(LabelFilePtr,iTest));
+            hbitmap = MakeLabelPreview(LabelFilePtr,iTest);
+            bmp = System.Drawing.Bitmap.FromHbitmap(hbitmap);
+            Utility.DeleteObject(hbitmap);
             if (FileName_tmp == null)
             {
                 lbfree(LabelFilePtr);
@@ -109,6 +115,7 @@ public partial class Preview : System.Web.UI.Page
         {
             bmp.Save(Response.OutputStream, ImageFormat.Gif);
             Response.ContentType = "image/gif";
+            bmp.Dispose();
             return;
         }
 
@@ -123,6 +130,9 @@ public partial class Preview : System.Web.UI.Page
         else
         {
             bttn.Save(Response.OutputStream, ImageFormat.Jpeg);
+            Response.ContentType = "image/jpeg";
         }
+        bttn.Dispose();
+        bmp.Dispose();
     }
 }

@@ -35,10 +35,9 @@ Public Class Admin_Admin
     Protected WithEvents Localize_LargeThan0 As Global.System.Web.UI.WebControls.Localize
 
     ''' <summary>
-    ''' A new page instance is created for each request, so this field holds only what the current
-    ''' request assigns to it.
+    ''' The preview size that Auto preview saves: the size GeneralConfig.xml comes with.
     ''' </summary>
-    Dim auto_Preview_Size As System.Drawing.Size
+    Dim auto_Preview_Size As New System.Drawing.Size(200, 150)
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         If Not Page.IsPostBack Then
@@ -173,6 +172,8 @@ Public Class Admin_Admin
             blnReturnValue = True
         Catch ex As Exception
             blnReturnValue = False
+            Label_Error.Visible = True
+            Label_Error.Text = ex.Message
         Finally
             ' If WriteTo throws, the writer is closed here so the file handle is released.
             If XmlWriter IsNot Nothing Then
@@ -261,7 +262,7 @@ Public Class Admin_Admin
         If Page.IsValid And Validate_Input() Then
 
             ' The session is updated only after the file has been written, so a failed write
-            ' leaves both unchanged and shows no message.
+            ' leaves both unchanged and shows its message.
             vReturn = UpdateConfigFile()
             If vReturn Then
                 UpdateConfigSessionVariable()
@@ -270,12 +271,14 @@ Public Class Admin_Admin
                 features.Width = Convert.ToUInt32(Session("Priview_Width"))
                 features.Height = Convert.ToUInt32(Session("Priview_Height"))
                 Try
-                    ' Old images are removed before new ones are generated. Errors from either
-                    ' step are written to the response, and the redirect still happens.
+                    ' Old images are removed before new ones are generated. An error from either
+                    ' step is shown on the page, which then stays.
                     cleanFormatImageFolder(Request.PhysicalApplicationPath & "FormatImage\")
                     prepareFormatImage(Session("IMGType"), Session("Resource_Folder"), Request.PhysicalApplicationPath & "FormatImage\", features)
                 Catch Err As Exception
-                    Response.Write(Err.Message)
+                    Label_Error.Visible = True
+                    Label_Error.Text = Err.Message
+                    Exit Sub
                 End Try
                 ' False does not end the response, so no ThreadAbortException is raised inside the
                 ' surrounding code.
@@ -335,7 +338,7 @@ Public Class Admin_Admin
         DisplayConfig()
     End Sub
 
-    Protected Sub CheckBox_AutoPreview_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBox_AutoPreview.CheckedChanged, CheckBox_AutoPreview.CheckedChanged
+    Protected Sub CheckBox_AutoPreview_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBox_AutoPreview.CheckedChanged
         TextBox_PreviewWidth.Enabled = (Not CheckBox_AutoPreview.Checked)
         TextBox_PreviewHeight.Enabled = (Not CheckBox_AutoPreview.Checked)
     End Sub

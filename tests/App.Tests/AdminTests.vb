@@ -43,6 +43,15 @@ Public Class AdminTests
         Next
         Assert.Contains("*Gif", admin.Options("DropDownList_IMGType"))
         Assert.Contains("*English (United States)", admin.Options("DropDownList_Culture"))
+
+        Update("CheckBox_AutoPreview=on")
+        config = File.ReadAllText(server.File("GeneralConfig.xml"))
+        For Each element As String In {"<Auto_Preview>True<", "<Preview_Width>200<", "<Preview_Height>150<"}
+            Assert.Contains(element, config)
+        Next
+        Using image As Drawing.Image = Drawing.Image.FromFile(server.File("FormatImage/ship.Gif"))
+            Assert.Equal(New Drawing.Size(179, 112), image.Size)
+        End Using
     End Sub
 
     <Fact>

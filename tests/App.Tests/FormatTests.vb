@@ -32,7 +32,7 @@ Public Class FormatTests
     End Sub
 
     Private Function Formats() As String()
-        Return Regex.Matches(browser.Html, "PrintLabel\.aspx\?FileName=[^""]*/(\w+\.fmt)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).Distinct().ToArray()
+        Return Regex.Matches(browser.Html, "PrintLabel\.aspx\?FileName=[^""]*%2f(\w+\.fmt)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).Distinct().ToArray()
     End Function
 
     Private Function PreviewImage() As String
@@ -59,7 +59,7 @@ Public Class FormatTests
         Assert.Contains("Shipping label", firstPage & browser.Html)
 
         browser.Post("DropDownList_Format=" & Path.Combine(Site.Samples, "price.fmt"), "Button_FMTPrevierw=Print")
-        Assert.EndsWith("/User/PrintLabel.aspx?FileName=" & Path.Combine(Site.Samples, "price.fmt"), browser.Url)
+        Assert.EndsWith("/User/PrintLabel.aspx?FileName=" & Net.WebUtility.UrlEncode(Path.Combine(Site.Samples, "price.fmt")), browser.Url, StringComparison.OrdinalIgnoreCase)
     End Sub
 
     <Fact>
@@ -72,6 +72,10 @@ Public Class FormatTests
 
         Assert.DoesNotContain("PrintLabel.aspx", admin.Html)
         Assert.DoesNotContain("formatView.aspx?Page=", admin.Html)
+
+        admin.Post("Button_FMTPrevierw=Print")
+        Assert.Equal(Net.HttpStatusCode.OK, admin.Status)
+        Assert.EndsWith("/User/formatView.aspx", admin.Url)
     End Sub
 
     <Fact>
@@ -152,6 +156,17 @@ Public Class FormatTests
             Assert.InRange(scaled.Height, 1, 60)
         End Using
         Using errorImage As Drawing.Image = Drawing.Image.FromStream(New MemoryStream(browser.Bytes("/User/printPreviewImage.aspx?FormatName=/none.fmt", type)))
+            Assert.Equal(New Drawing.Size(200, 120), errorImage.Size)
+        End Using
+
+        ' Another session's label and a format outside the session's folders give the error image too.
+        Dim otherSession As Browser = Browser.SignedIn(server, "Admin", "admin")
+        Using errorImage As Drawing.Image = Drawing.Image.FromStream(New MemoryStream(otherSession.Bytes(image, type)))
+            Assert.Equal(New Drawing.Size(200, 120), errorImage.Size)
+        End Using
+        Directory.CreateDirectory(server.File("other"))
+        File.Copy(Path.Combine(Site.Samples, "ship.fmt"), server.File("other/ship.fmt"), True)
+        Using errorImage As Drawing.Image = Drawing.Image.FromStream(New MemoryStream(browser.Bytes("/User/printPreviewImage.aspx?FormatName=" & server.File("other/ship.fmt"), type)))
             Assert.Equal(New Drawing.Size(200, 120), errorImage.Size)
         End Using
     End Sub

@@ -26,6 +26,10 @@ public class LabelInfoTests : IClassFixture<LabelProgram>
         Assert.Equal("Customer name", label.Fields[0].PromptLine1);
         Assert.Equal(8, label.Fields[2].DataType);
         Assert.Equal(new[] { "Road", "Rail", "Air" }, label.Fields[2].WhenPrintedValueOptions);
+
+        string named = Path.Combine(program.NewFolder(), "Łódź.fmt");
+        File.Copy(Path.Combine(LabelProgram.Samples, "ship.fmt"), named);
+        Assert.Equal("Shipping label", new LabelInfo(named).Description);
     }
 
     [Fact]
@@ -62,5 +66,6 @@ public class LabelInfoTests : IClassFixture<LabelProgram>
 
         Assert.True(job > 0);
         Assert.Equal("Morning run\tDock 1\t2\t5\tship.fmt\tNPS_ann\t\tCustomer=Müller & Co\tCarrier=Rail\n", program.Spool);
+        Assert.Equal(0, new LabelInfo().CreateJob("Morning run", "Dock 1", 2, 5, "ship.fmt", "ann"));
     }
 }

@@ -28,6 +28,14 @@ public class UtilityTests : IClassFixture<LabelProgram>
     }
 
     [Fact]
+    public void ReadsTheProcessorAndFindsA64BitSystemFromWindows7On()
+    {
+        // The stand-in of the Windows API reports Windows 7 on an x64 processor.
+        Assert.Equal(9, new RunningOSVersion().ProcessorArch);
+        Assert.True(new RunningOSVersion().OSIs64Bit);
+    }
+
+    [Fact]
     public void WritesThumbnailsWithinThePreviewSizeAndRebuildsOnlyNewerFormats()
     {
         string formats = program.NewFolder(), images = program.NewFolder() + "/";

@@ -243,7 +243,7 @@ namespace LabelInformation
 
 		}
 
-		public LabelInfo() : this("")
+		public LabelInfo()
 		{
 		}
 

@@ -242,14 +242,20 @@ namespace UtilityClass
 
         public ushort ProcessorArch
         {
-            get { return processorarch; }
+            get
+            {
+                SYSTEM_INFO si = new SYSTEM_INFO();
+                GetNativeSystemInfo(ref si);
+                processorarch = si.uProcessorInfo.wProcessorArchitecture;
+                return processorarch;
+            }
         }
 
         public bool OSIs64Bit
         {
             get
             {
-                if (this.WindowsXPx64 || WindowsServer2003 || this.WindowsVista || this.WindowsLonghornServer)
+                if (this.WindowsXPx64 || WindowsServer2003 || osvi.dwMajorVersion >= 6)
                 {
                     SYSTEM_INFO si = new SYSTEM_INFO();
                     GetNativeSystemInfo(ref si);

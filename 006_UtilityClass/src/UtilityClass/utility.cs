@@ -94,7 +94,9 @@ namespace UtilityClass
                 }
 
                 hbitmapTest = MakeLabelPreview(fp, true);
+                Bitmap blank = bmp;
                 bmp = Image.FromHbitmap(hbitmapTest);
+                blank.Dispose();
 
                 calculatePreviewSize(ref previewSize, (uint)bmp.Width, (uint)bmp.Height,previewConfigSize);
 
@@ -122,11 +124,14 @@ namespace UtilityClass
                     bmp.Save(FMTIMagePath + ImageName, System.Drawing.Imaging.ImageFormat.Gif);
                 }
             }
-            bmp.Dispose();
-            if (hbitmapTest != IntPtr.Zero)
-                DeleteObject(hbitmapTest);
-            if (fp != IntPtr.Zero)
-                lbfree(fp);
+            finally
+            {
+                bmp.Dispose();
+                if (hbitmapTest != IntPtr.Zero)
+                    DeleteObject(hbitmapTest);
+                if (fp != IntPtr.Zero)
+                    lbfree(fp);
+            }
         }
 
 
@@ -231,18 +236,12 @@ namespace UtilityClass
 
         public static byte[] ConvertToByteArray(string stringValue)
         {
-            int i = 0;
             if (stringValue == null)
             {
                 return null;
             }
-            byte[] byteArray = new byte[stringValue.Length + 1];
-            foreach (char c in stringValue)
-            {
-                byteArray[i++] = System.Convert.ToByte(c);
-            }
-            byteArray[i] = 0;
-            return byteArray;
+            // The native side takes the system's code page, ended by a zero byte.
+            return System.Text.Encoding.Default.GetBytes(stringValue + "\0");
         }
 
         public static short getFormatFilesFromDirectories(string folderNames, ref string [] allFormatFiles)
