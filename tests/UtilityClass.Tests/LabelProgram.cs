@@ -4,7 +4,7 @@ using System.IO;
 // The label program's folder is a setting of the whole process.
 [assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
 
-// Points part 006 at the label program's stand-in with its printers, in a folder of the test's own.
+// Points the utility library at the label program's stand-in with its printers, in a folder of the test's own.
 public class LabelProgram : IDisposable
 {
     public readonly string Home = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
