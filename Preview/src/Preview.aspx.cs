@@ -26,7 +26,7 @@ public partial class Preview : System.Web.UI.Page
     	bool            iTest = true;
         Bitmap          bmp;
         string          FormatName;
-        String          FileName_tmp;
+        String          fpParameter;
         byte[]          FileName;
         bool            IsError = false;
         string[]        formats = new string[1000];
@@ -36,8 +36,8 @@ public partial class Preview : System.Web.UI.Page
         {
             Utility.setDllImportPath();
         }
-        FileName_tmp = Request.QueryString["fp"];
-        if (FileName_tmp == null)
+        fpParameter = Request.QueryString["fp"];
+        if (fpParameter == null)
         {
             FormatName = Request.QueryString["FormatName"];
             if (FormatName == null)
@@ -52,18 +52,11 @@ public partial class Preview : System.Web.UI.Page
         }
         else
         {
-            try
-            {
-                LabelFilePtr = (IntPtr)Convert.ToInt64(FileName_tmp);
-                // Only the handle of the label that this session's print page holds is used.
-                LabelInfo label = Session["LabelInfo"] as LabelInfo;
-                if (label == null || label.LabelFilePtr != LabelFilePtr)
-                    LabelFilePtr = IntPtr.Zero;
-            }
-            catch (Exception)
-            {
-                throw;
-            }
+            LabelFilePtr = (IntPtr)Convert.ToInt64(fpParameter);
+            // Only the handle of the label that this session's print page holds is used.
+            LabelInfo label = Session["LabelInfo"] as LabelInfo;
+            if (label == null || label.LabelFilePtr != LabelFilePtr)
+                LabelFilePtr = IntPtr.Zero;
         }
 
         if (LabelFilePtr != IntPtr.Zero)
@@ -79,7 +72,7 @@ public partial class Preview : System.Web.UI.Page
             hbitmap = MakeLabelPreview(LabelFilePtr,iTest);
             bmp = System.Drawing.Bitmap.FromHbitmap(hbitmap);
             Utility.DeleteObject(hbitmap);
-            if (FileName_tmp == null)
+            if (fpParameter == null)
             {
                 lbfree(LabelFilePtr);
             }
@@ -93,7 +86,7 @@ public partial class Preview : System.Web.UI.Page
         Size maxSize     = default(Size);
             
         String maxWidth     = Request.QueryString["Width"];
-        String maxHeigth    = Request.QueryString["Heigth"];
+        String maxHeight    = Request.QueryString["Heigth"];
 
         if (maxWidth == null)
         {
@@ -103,7 +96,7 @@ public partial class Preview : System.Web.UI.Page
         {
             maxSize.Width   = Convert.ToInt32(maxWidth);
         }
-        if (maxHeigth == null)
+        if (maxHeight == null)
         {
             maxSize.Height = 0;
         }
@@ -121,18 +114,18 @@ public partial class Preview : System.Web.UI.Page
 
         Utility.calculatePreviewSize(ref PreviewSize,(uint)bmp.Width,(uint)bmp.Height,maxSize);
 		
-        Bitmap bttn = (Bitmap)bmp.GetThumbnailImage(PreviewSize.Width, PreviewSize.Height, null, IntPtr.Zero);
+        Bitmap thumbnail = (Bitmap)bmp.GetThumbnailImage(PreviewSize.Width, PreviewSize.Height, null, IntPtr.Zero);
         Response.ContentType = "image/gif";
         if(!IsError)
         {
-            bttn.Save(Response.OutputStream, ImageFormat.Gif);
+            thumbnail.Save(Response.OutputStream, ImageFormat.Gif);
         }
         else
         {
-            bttn.Save(Response.OutputStream, ImageFormat.Jpeg);
+            thumbnail.Save(Response.OutputStream, ImageFormat.Jpeg);
             Response.ContentType = "image/jpeg";
         }
-        bttn.Dispose();
+        thumbnail.Dispose();
         bmp.Dispose();
     }
 }

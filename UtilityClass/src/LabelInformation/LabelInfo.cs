@@ -383,7 +383,7 @@ namespace LabelInformation
 		{
 
 			ushort cbProp,pid;
-			int cb,i,j,cbData;
+			int cb,i,cbData;
 			ArrayList fieldList = new ArrayList();
 
 			try
@@ -403,7 +403,7 @@ namespace LabelInformation
 
 					do
 					{
-						int alen, kwidth;
+						int keysRead;
 
 						cbProp = m_binReader.ReadUInt16();
 						pid = m_binReader.ReadUInt16();
@@ -462,33 +462,33 @@ namespace LabelInformation
 
 									byte[] buffer;
 									byte[] KeyOptions = new byte[0];
-									kwidth = 0;
+									keysRead = 0;
 									int successfulReads = 0;
 									int keysFound = 0;
 
 									do
 									{
 										buffer = new byte[MAXKEYLIST * 256];
-										kwidth = TListKeyOptions(LabelFilePtr,keysFound,buffer,0);
+										keysRead = TListKeyOptions(LabelFilePtr,keysFound,buffer,0);
 
-										if (kwidth > 0)
+										if (keysRead > 0)
 										{
-											Array.Resize<byte>(ref buffer, (field.SearchField1OptionWidth + 1)*kwidth);
+											Array.Resize<byte>(ref buffer, (field.SearchField1OptionWidth + 1)*keysRead);
 											Array.Resize<byte>(ref KeyOptions, KeyOptions.Length + buffer.Length);
 											Array.Copy(buffer,0,KeyOptions,successfulReads,buffer.Length);
 											successfulReads += buffer.Length;
-											keysFound += kwidth;
+											keysFound += keysRead;
 										}
 
-									}while(kwidth == MAXKEYLIST);
+									}while(keysRead == MAXKEYLIST);
 
 									field.Key1Options = new string[keysFound];
 									int kp=0;
 
 									for(int k=0;k < keysFound;k++)
 									{
-										String bb = Encoding.ASCII.GetString(KeyOptions,kp,field.SearchField1OptionWidth).TrimEnd(new char[] {});
-										field.Key1Options[k] =  bb.TrimEnd(new char[] {'\0'});
+										String keyOption = Encoding.ASCII.GetString(KeyOptions,kp,field.SearchField1OptionWidth).TrimEnd(new char[] {});
+										field.Key1Options[k] =  keyOption.TrimEnd(new char[] {'\0'});
 										kp+= field.SearchField1OptionWidth+1;
 									}
 								}

@@ -113,7 +113,7 @@ namespace UtilityClass
                 smallImage.Dispose();
    
             }
-            catch (Exception e)
+            catch (Exception)
             {
                 if (ImageType == "JPEG")
                 {
@@ -279,7 +279,7 @@ namespace UtilityClass
                 if (k == 0)
                     return 0;
             }
-            catch (Exception e)
+            catch (Exception)
             {
                 return 0;
             }
