@@ -60,9 +60,9 @@ Public Class Global_asax
         Try
 
             'Variable Declaration
-            Dim lsEasylabelFeatures As EasylabelFeatures
+            Dim features As EasylabelFeatures
             Dim imgSize As Size
-            Dim alUserName As String
+            Dim userName As String
 
             'Check if easylabel have been installed on the OS
             If Utility.isEasyLabelInstalled() = False Then
@@ -78,12 +78,12 @@ Public Class Global_asax
             End If
 
             ' GIC (Check Key)
-            lsEasylabelFeatures = New EasylabelFeatures(False)
+            features = New EasylabelFeatures(False)
             imgSize = New Size
             Session("Demo") = "False"
 
             ' If allow printserver not valid
-            If Not lsEasylabelFeatures.AllowNetPrintServer Then
+            If Not features.AllowNetPrintServer Then
                 ' CompleteRequest ends the request after the redirect, so the requested page does not
                 ' run, and the session keys below stay unset for this session.
                 Response.Redirect("~/NoKey.aspx", False)
@@ -91,20 +91,20 @@ Public Class Global_asax
                 Exit Sub
             End If
 
-            If lsEasylabelFeatures.TheEasylabelProgramType = ProgramType.DEMO Then
+            If features.TheEasylabelProgramType = ProgramType.DEMO Then
                 Session("Demo") = "True"
             End If
 
             'Get the user name
-            alUserName = System.Web.HttpContext.Current.User.Identity.Name
+            userName = System.Web.HttpContext.Current.User.Identity.Name
 
             'Store in the session
             Session("UserName") = "default"
-            If Not alUserName = "" Then
+            If Not userName = "" Then
                 'Set new service id
-                Session("UserName") = alUserName
+                Session("UserName") = userName
 
-                Session("UserResourceFolder") = getUserFormatFolder(alUserName)
+                Session("UserResourceFolder") = getUserFormatFolder(userName)
             End If
 
             'Server path for the label set folder ( this is not actual storage path and it will be worthy if it load from DB)
@@ -198,7 +198,7 @@ Public Class Global_asax
     Public Function findUserRole(ByVal userName As String) As String
         Dim users As New XmlDocument
         ' This is returned when no entry matches or when loading or searching throws.
-        Dim fullname As New String("User")
+        Dim role As String = "User"
         Dim userRoot As XmlElement
         Dim userNode As Integer
 
@@ -221,7 +221,7 @@ Public Class Global_asax
                 For userNode = 0 To userRoot.ChildNodes.Count - 1
 
                     If userRoot.ChildNodes(userNode).Attributes.ItemOf(Application("UserNameAttribute")).Value = userName Then
-                        fullname = userRoot.ChildNodes(userNode).Attributes.ItemOf(Application("UserRoleAttribute")).Value
+                        role = userRoot.ChildNodes(userNode).Attributes.ItemOf(Application("UserRoleAttribute")).Value
                         Exit For
                     End If
 
@@ -233,7 +233,7 @@ Public Class Global_asax
 
         End Try
 
-        Return fullname
+        Return role
 
     End Function
 
@@ -247,7 +247,7 @@ Public Class Global_asax
         Dim configset As New XmlDocument
         Dim node As XmlNode
         Dim configList As XmlNodeList
-        Dim Settingfield As New String("")
+        Dim Settingfield As String = ""
         Try
             configset.XmlResolver = Nothing
 
@@ -313,27 +313,27 @@ Public Class Global_asax
     ''' </summary>
     Function isMobileDevice() As Boolean
         Dim useragent As String
-        Dim myiPhone As Boolean = False
-        Dim blazeriPhone As System.Web.HttpBrowserCapabilities
+        Dim isMobile As Boolean = False
+        Dim browser As System.Web.HttpBrowserCapabilities
 
-        blazeriPhone = Request.Browser
+        browser = Request.Browser
 
         'Pick up mobile browsing from Apache Cordova
-        If blazeriPhone.IsMobileDevice Then
-            myiPhone = True
+        If browser.IsMobileDevice Then
+            isMobile = True
         Else
             useragent = If(Request.ServerVariables("HTTP_USER_AGENT"), "")
             ' Get mobile devices that return Palm profile (Blackberry Torch)
             If useragent.Contains("Palm") Then
-                myiPhone = True
+                isMobile = True
             End If
             ' Get mobile device running a Webkit profile
             If useragent.Contains("BlackBerry") Then
-                myiPhone = True
+                isMobile = True
             End If
 
         End If
-        Return myiPhone
+        Return isMobile
     End Function
 
 
@@ -344,7 +344,7 @@ Public Class Global_asax
     ''' </summary>
     Protected Function getUserFormatFolder(ByVal username As String) As String
 
-        Dim stringformatServer As String = Nothing
+        Dim formatFolder As String = Nothing
         Dim users As New XmlDocument
         Dim userRoot As XmlElement
         Dim userNode As Integer
@@ -365,7 +365,7 @@ Public Class Global_asax
                 For userNode = 0 To userRoot.ChildNodes.Count - 1
 
                     If userRoot.ChildNodes(userNode).Attributes.ItemOf(Application("UserNameAttribute")).Value = username Then
-                        stringformatServer = userRoot.ChildNodes(userNode).Attributes.ItemOf(Application("FormatFolderAttribute")).Value
+                        formatFolder = userRoot.ChildNodes(userNode).Attributes.ItemOf(Application("FormatFolderAttribute")).Value
                         Session("UseSystemFormatFolder") = userRoot.ChildNodes(userNode).Attributes.ItemOf(Application("UseSystemFormatFolderAttribute")).Value
                         Exit For
                     End If
@@ -379,7 +379,7 @@ Public Class Global_asax
         End Try
 
 
-        Return stringformatServer
+        Return formatFolder
 
     End Function
 

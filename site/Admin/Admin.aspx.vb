@@ -109,8 +109,8 @@ Public Class Admin_Admin
         ' With no resolver, DTDs and external entities referenced by the file are not fetched.
         objXMLDoc.XmlResolver = Nothing
         Dim blnReturnValue As Boolean = False
-        previewsize_width = New String("")
-        previewsize_height = New String("")
+        previewsize_width = ""
+        previewsize_height = ""
 
         Try
 
@@ -255,7 +255,7 @@ Public Class Admin_Admin
     Protected Sub Button_Update_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button_Update.Click
         ' update the config file and save it.
         Dim vReturn As Boolean
-        Dim features As New System.Drawing.Size
+        Dim previewSize As New System.Drawing.Size
 
         ' And evaluates both sides, so Validate_Input runs and may set Label_Error even when the
         ' page validators have already failed.
@@ -268,13 +268,13 @@ Public Class Admin_Admin
                 UpdateConfigSessionVariable()
                 ' In manual mode these values have already passed Validate_TextBoxField. Example:
                 ' "120" becomes a width of 120.
-                features.Width = Convert.ToUInt32(Session("Priview_Width"))
-                features.Height = Convert.ToUInt32(Session("Priview_Height"))
+                previewSize.Width = Convert.ToUInt32(Session("Priview_Width"))
+                previewSize.Height = Convert.ToUInt32(Session("Priview_Height"))
                 Try
                     ' Old images are removed before new ones are generated. An error from either
                     ' step is shown on the page, which then stays.
                     cleanFormatImageFolder(Request.PhysicalApplicationPath & "FormatImage\")
-                    prepareFormatImage(Session("IMGType"), Session("Resource_Folder"), Request.PhysicalApplicationPath & "FormatImage\", features)
+                    prepareFormatImage(Session("IMGType"), Session("Resource_Folder"), Request.PhysicalApplicationPath & "FormatImage\", previewSize)
                 Catch Err As Exception
                     Label_Error.Visible = True
                     Label_Error.Text = Err.Message
@@ -288,15 +288,14 @@ Public Class Admin_Admin
     End Sub
 
     Protected Sub changeUserAuthentication(ByVal signonRequired As Boolean)
-        Dim webcfg As New String(Request.PhysicalApplicationPath & "User\Web.config")
-        Dim A_Tag As New String("allow")
-        Dim D_Tag As New String("deny")
+        Dim webcfg As String = Request.PhysicalApplicationPath & "User\Web.config"
+        Dim A_Tag As String = "allow"
+        Dim D_Tag As String = "deny"
 
         Dim webcfgDoc As New System.Xml.XmlDocument()
         Dim webcfgRoot As System.Xml.XmlNode
         Dim authentNode As System.Xml.XmlNode
         Dim modeNode As System.Xml.XmlNode
-        Dim stwr As System.Xml.XmlTextWriter = Nothing
 
         webcfgDoc.XmlResolver = Nothing
 

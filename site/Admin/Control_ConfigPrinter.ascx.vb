@@ -104,10 +104,10 @@ Partial Class Admin_Control_ConfigPrinter
     ''' </summary>
     Protected Sub SetPrinterNumber()
 
-        Dim ListControl_ As New Tharo.Easylabel.Features.EasylabelFeatures(False)
+        Dim features As New Tharo.Easylabel.Features.EasylabelFeatures(False)
 
-        If ListControl_.AllowNetPrintServer Then
-            numberOfPrinters = ListControl_.NetPrintServerPrinterCount
+        If features.AllowNetPrintServer Then
+            numberOfPrinters = features.NetPrintServerPrinterCount
         Else
             numberOfPrinters = 0
         End If

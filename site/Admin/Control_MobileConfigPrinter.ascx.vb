@@ -139,13 +139,13 @@ Partial Class Admin_Control_MobileConfigPrinter
                     If i >= numberOfPrinters Then
                         Exit For
                     End If
-                    Dim nosuchPrinter As XmlElement = XmlDoc.CreateElement("Selected_Printer")
+                    Dim selectedPrinter As XmlElement = XmlDoc.CreateElement("Selected_Printer")
                     ConfigedPrt.GetPrinterInfo(i, Prtinfo)
                     ListBox_SelectedPrinter.Items.Add(Prtinfo.PrinterName)
 
-                    nosuchPrinter.InnerText = Prtinfo.PrinterName
+                    selectedPrinter.InnerText = Prtinfo.PrinterName
 
-                    nodePrts.AppendChild(nosuchPrinter)
+                    nodePrts.AppendChild(selectedPrinter)
                 Next
                 XmlDoc.Save(Request.PhysicalApplicationPath + Application.Item("GenConfigFile"))
 
@@ -185,16 +185,16 @@ Partial Class Admin_Control_MobileConfigPrinter
 
         ' Names are copied before removing anything, because each removal shifts the indices of
         ' the items after it.
-        Dim passMe(index.Length - 1) As String
+        Dim removedPrinters(index.Length - 1) As String
 
         Dim i As Integer
         For i = 0 To index.Length - 1
-            passMe(i) = ListBox_SelectedPrinter.Items(index(i)).Text
+            removedPrinters(i) = ListBox_SelectedPrinter.Items(index(i)).Text
         Next
 
         For j As Integer = 0 To index.Length - 1
-            ListBox_SelectedPrinter.Items.Remove(passMe(j))
-            ListBox_Printers.Items.Add(passMe(j))
+            ListBox_SelectedPrinter.Items.Remove(removedPrinters(j))
+            ListBox_Printers.Items.Add(removedPrinters(j))
         Next
         ListBox_SelectedPrinter.ClearSelection()
         Button_removePrt.Enabled = False
@@ -209,10 +209,10 @@ Partial Class Admin_Control_MobileConfigPrinter
 
             Dim nodePrts As XmlNode = XmlDoc.SelectSingleNode("//Selected_Printers")
 
-            Dim nosuchPrinter As XmlElement = XmlDoc.CreateElement("Selected_Printer")
-            nosuchPrinter.InnerText = printerName
+            Dim selectedPrinter As XmlElement = XmlDoc.CreateElement("Selected_Printer")
+            selectedPrinter.InnerText = printerName
 
-            nodePrts.AppendChild(nosuchPrinter)
+            nodePrts.AppendChild(selectedPrinter)
             XmlDoc.Save(Request.PhysicalApplicationPath + Application.Item("GenConfigFile"))
 
 
@@ -286,19 +286,19 @@ Partial Class Admin_Control_MobileConfigPrinter
     Protected Sub Button_Transfer_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button_Transfer.Click
         Dim transfer As Integer = ListBox_Printers.GetSelectedIndices.Length
 
-        ' With no selection, transfer is 0 and passMe(-1) is an empty array, so neither loop runs.
-        ' Slots past ValueItems stay Nothing when a printer is refused.
-        Dim passMe(transfer - 1) As String
-        Dim ValueItems As Integer = 0
+        ' With no selection, transfer is 0 and movedPrinters(-1) is an empty array, so neither loop
+        ' runs. Slots past movedCount stay Nothing when a printer is refused.
+        Dim movedPrinters(transfer - 1) As String
+        Dim movedCount As Integer = 0
         For i As Integer = 0 To ListBox_Printers.GetSelectedIndices.Length - 1
             If PrinterAllowToSelect(ListBox_Printers.Items(ListBox_Printers.GetSelectedIndices(i)).Text) Then
                 ListBox_SelectedPrinter.Items.Add(ListBox_Printers.Items(ListBox_Printers.GetSelectedIndices(i)))
-                passMe(ValueItems) = ListBox_Printers.Items(ListBox_Printers.GetSelectedIndices(i)).Text
-                ValueItems = ValueItems + 1
+                movedPrinters(movedCount) = ListBox_Printers.Items(ListBox_Printers.GetSelectedIndices(i)).Text
+                movedCount = movedCount + 1
             End If
         Next
-        For j As Integer = 0 To passMe.Length - 1
-            Dim item As New ListItem(passMe(j))
+        For j As Integer = 0 To movedPrinters.Length - 1
+            Dim item As New ListItem(movedPrinters(j))
             If (ListBox_Printers.Items.Contains(item)) Then
                 ListBox_Printers.Items.Remove(item.Text)
             End If

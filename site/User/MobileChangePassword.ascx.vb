@@ -24,13 +24,13 @@ Public Class MobileChangePassword
 
     ' *** Perform the actual update of the password in the account store.
     Protected Sub ChangePassword1_ChangedPassword(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChangePasswordPushButton.Click
-        Dim m_Users As XmlDocument = New XmlDocument()
-        Dim m_root As XmlElement
-        Dim m_FileFullPath As String
+        Dim users As XmlDocument = New XmlDocument()
+        Dim root As XmlElement
+        Dim filename As String
         Dim xmlWr As XmlTextWriter = Nothing
         Dim nodeNo As Integer
 
-        m_FileFullPath = Request.PhysicalApplicationPath + Application("UsersDataFile")
+        filename = Request.PhysicalApplicationPath + Application("UsersDataFile")
 
         Page.Validate()
         If Page.IsValid = False Then
@@ -42,23 +42,23 @@ Public Class MobileChangePassword
         Application.Lock()
         Try
             ' Load user data file
-            m_Users.XmlResolver = Nothing
-            m_Users.Load(m_FileFullPath)
-            m_root = m_Users.DocumentElement
-            If m_root.HasChildNodes = True Then
-                For nodeNo = 0 To m_root.ChildNodes.Count - 1
-                    If m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserNameAttribute")).Value = HttpContext.Current.User.Identity.Name Then
+            users.XmlResolver = Nothing
+            users.Load(filename)
+            root = users.DocumentElement
+            If root.HasChildNodes = True Then
+                For nodeNo = 0 To root.ChildNodes.Count - 1
+                    If root.ChildNodes.Item(nodeNo).Attributes(Application("UserNameAttribute")).Value = HttpContext.Current.User.Identity.Name Then
                         ' User name Found, update password
-                        m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserPWDAttribute")).Value = FormsAuthentication.HashPasswordForStoringInConfigFile(NewPassword.Text, Application("PasswordFormat"))
+                        root.ChildNodes.Item(nodeNo).Attributes(Application("UserPWDAttribute")).Value = FormsAuthentication.HashPasswordForStoringInConfigFile(NewPassword.Text, Application("PasswordFormat"))
                         Exit For
                     End If
                 Next
             End If
-            m_Users.PreserveWhitespace = True
-            xmlWr = New XmlTextWriter(m_FileFullPath, System.Text.Encoding.UTF8)
+            users.PreserveWhitespace = True
+            xmlWr = New XmlTextWriter(filename, System.Text.Encoding.UTF8)
             xmlWr.Formatting = Formatting.Indented
 
-            m_Users.WriteTo(xmlWr)
+            users.WriteTo(xmlWr)
             xmlWr.Close()
 
         Catch ex As Exception
@@ -74,25 +74,25 @@ Public Class MobileChangePassword
 
     ' *** Verify Current password - Responsible for "Current Password" ServerValidate event
     Sub CurrentPasswordValidate(ByVal source As Object, ByVal args As System.Web.UI.WebControls.ServerValidateEventArgs)
-        Dim m_Users As XmlDocument = New XmlDocument()
-        Dim m_root As XmlElement
-        Dim m_FileFullPath As String
+        Dim users As XmlDocument = New XmlDocument()
+        Dim root As XmlElement
+        Dim filename As String
         Dim nodeNo As Integer
 
-        m_FileFullPath = Request.PhysicalApplicationPath + Application("UsersDataFile")
+        filename = Request.PhysicalApplicationPath + Application("UsersDataFile")
 
         ' Setting IsValid result
         args.IsValid = False
 
         Try
             ' Load user data file
-            m_Users.XmlResolver = Nothing
-            m_Users.Load(m_FileFullPath)
-            m_root = m_Users.DocumentElement
-            If m_root.HasChildNodes = True Then
-                For nodeNo = 0 To m_root.ChildNodes.Count - 1
-                    If m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserNameAttribute")).Value = HttpContext.Current.User.Identity.Name Then
-                        If m_root.ChildNodes.Item(nodeNo).Attributes(Application("UserPWDAttribute")).Value = FormsAuthentication.HashPasswordForStoringInConfigFile(CurrentPassword.Text, Application("PasswordFormat")) Then
+            users.XmlResolver = Nothing
+            users.Load(filename)
+            root = users.DocumentElement
+            If root.HasChildNodes = True Then
+                For nodeNo = 0 To root.ChildNodes.Count - 1
+                    If root.ChildNodes.Item(nodeNo).Attributes(Application("UserNameAttribute")).Value = HttpContext.Current.User.Identity.Name Then
+                        If root.ChildNodes.Item(nodeNo).Attributes(Application("UserPWDAttribute")).Value = FormsAuthentication.HashPasswordForStoringInConfigFile(CurrentPassword.Text, Application("PasswordFormat")) Then
                             ' Current password is OK
                             args.IsValid = True
                         Else

@@ -74,8 +74,6 @@ Partial Class PrintLabel
 
                 ReDim whenPrintedDropDowns(EZLabelInfo.FieldCount)
 
-                Dim index As Integer = EZLabelInfo.FieldCount
-
                 showFMTPReview(format)
                 displayVariableField(format)
                 addPrintRequestPanel()
@@ -148,9 +146,9 @@ Partial Class PrintLabel
     Sub showFMTPReview(ByVal formatName As String)
         Me.initFMTPreviewPanel()
 
-        Dim pic_landmark As New Label
-        pic_landmark.Text = Path.GetFileName(format) & " Preview"
-        Me.previewPanel.Controls.Add(pic_landmark)
+        Dim previewCaption As New Label
+        previewCaption.Text = Path.GetFileName(format) & " Preview"
+        Me.previewPanel.Controls.Add(previewCaption)
         Me.previewPanel.Controls.Add(New LiteralControl("<br>"))
         Me.previewPanel.Controls.Add(New LiteralControl("<br>"))
 
@@ -187,7 +185,6 @@ Partial Class PrintLabel
         Dim id As String
         Dim row1 As TableRow
         Dim cell As TableCell
-        Dim editTextBox As New TextBox
         Dim label1 As Label
         Dim variableTable As New Table
 
@@ -588,7 +585,7 @@ Partial Class PrintLabel
                 ' Can not put M file handler into above " If myField(index).Source = "W" Or myField(index).Source = "N" Then"
                 If EZLabelInfo.Fields(index).Source = "M" Then
                     needSubmitRequest = False
-                    Dim mKey As String = New String("")
+                    Dim mKey As String = ""
 
                     If EZLabelInfo.Fields(index).NumberOfKeys > 0 Then
                         needSubmitRequest = True
@@ -966,10 +963,6 @@ Partial Class PrintLabel
 #End Region
 
     Sub printCommandBtn_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim controlsCounts As Integer = Me.printRequestPanel.Controls.Count
-        Dim index As Integer = 0
-
-        Dim printerNumber As Integer = 0
         Dim batchOfPrinted As Integer
         Dim labelPerBatch As Integer
         Dim jobDescript As String = ""
@@ -977,9 +970,7 @@ Partial Class PrintLabel
         Dim selectedPrinter As String = ""
         Dim returncode As Integer
 
-        Dim printQuestTable As New Table
-        Dim ctrlMsgToUser As New TextBox
-        Dim printRqtLabel As New Label
+        Dim requestTextBox As New TextBox
         Dim printerDropDown As New DropDownList
         Dim objFeatureEnabled As New Tharo.Easylabel.Features.EasylabelFeatures(False)
         Dim maxBatchOfPrinted As Int32
@@ -992,40 +983,40 @@ Partial Class PrintLabel
 
         Try
             'Get reuest form
-            ctrlMsgToUser = CType(Me.iteralSearchControl("Batches", printRequestPanel), TextBox)
-            If Not ctrlMsgToUser Is Nothing Then
+            requestTextBox = CType(Me.iteralSearchControl("Batches", printRequestPanel), TextBox)
+            If Not requestTextBox Is Nothing Then
                 If objFeatureEnabled.NumberofBatchesIsLimited(maxBatchOfPrinted) Then
-                    batchOfPrinted = CInt(Math.Min(Convert.ToUInt32(ctrlMsgToUser.Text), maxBatchOfPrinted))
+                    batchOfPrinted = CInt(Math.Min(Convert.ToUInt32(requestTextBox.Text), maxBatchOfPrinted))
                 Else
-                    batchOfPrinted = CInt(Convert.ToUInt32(ctrlMsgToUser.Text))
+                    batchOfPrinted = CInt(Convert.ToUInt32(requestTextBox.Text))
                 End If
             End If
 
-            ctrlMsgToUser = CType(Me.iteralSearchControl("BatchSize", printRequestPanel), TextBox)
-            If Not ctrlMsgToUser Is Nothing Then
-                If Not String.IsNullOrEmpty(ctrlMsgToUser.Text) Then
+            requestTextBox = CType(Me.iteralSearchControl("BatchSize", printRequestPanel), TextBox)
+            If Not requestTextBox Is Nothing Then
+                If Not String.IsNullOrEmpty(requestTextBox.Text) Then
                     If objFeatureEnabled.NumberofLabelsPrintedIsLimited(maxLabelsPerBatch) Then
-                        labelPerBatch = CInt(Math.Min(maxLabelsPerBatch, Convert.ToUInt32(ctrlMsgToUser.Text)))
+                        labelPerBatch = CInt(Math.Min(maxLabelsPerBatch, Convert.ToUInt32(requestTextBox.Text)))
                     Else
-                        labelPerBatch = CInt(Convert.ToUInt32(ctrlMsgToUser.Text))
+                        labelPerBatch = CInt(Convert.ToUInt32(requestTextBox.Text))
                     End If
                 Else
                     labelPerBatch = 1
                 End If
             End If
 
-            ctrlMsgToUser = CType(Me.iteralSearchControl("JobDescription", printRequestPanel), TextBox)
-            If Not ctrlMsgToUser Is Nothing Then
-                jobDescript = ctrlMsgToUser.Text
+            requestTextBox = CType(Me.iteralSearchControl("JobDescription", printRequestPanel), TextBox)
+            If Not requestTextBox Is Nothing Then
+                jobDescript = requestTextBox.Text
             End If
 
             'Get Where Clause information
-            ctrlMsgToUser = CType(Me.iteralSearchControl("SQL Where Clause", printRequestPanel), TextBox)
-            If Not ctrlMsgToUser Is Nothing Then
-                whereClause = ctrlMsgToUser.Text
+            requestTextBox = CType(Me.iteralSearchControl("SQL Where Clause", printRequestPanel), TextBox)
+            If Not requestTextBox Is Nothing Then
+                whereClause = requestTextBox.Text
                 Dim checkClause As String = whereClause.ToLowerInvariant()
                 If checkClause.Contains("drop") Or checkClause.Contains("delete") Or checkClause.Contains("update") Or checkClause.Contains("insert") Or checkClause.Contains("union") Or checkClause.Contains(";") Or checkClause.Contains("--") Then
-                    ctrlMsgToUser.Text = "Invalid Where Clause"
+                    requestTextBox.Text = "Invalid Where Clause"
                     Return
                 End If
                 LabelInfo.lbset(Me.EZLabelInfo.LabelFilePtr, 0)
@@ -1097,7 +1088,7 @@ Partial Class PrintLabel
     End Sub
 
     Function errorMessage(ByVal errCode As Integer) As String
-        Dim errMsg As New String("")
+        Dim errMsg As String = ""
 
         Select Case errCode
             Case -1

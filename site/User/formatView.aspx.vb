@@ -46,9 +46,9 @@ Partial Class formatView
     End Sub
 
     Public Sub displayFormat()
-        Dim allFolders As String() = New String(1000) {}
+        Dim allFormatFiles As String() = New String(1000) {}
         Try
-            getFormatFilesFromDirectories(Session("allFolders"), allFolders)
+            getFormatFilesFromDirectories(Session("allFolders"), allFormatFiles)
         Catch ex As Exception
             Response.Write(ex.Message)
             Exit Sub
@@ -58,40 +58,40 @@ Partial Class formatView
         ' Example: page 3 with 5 per page starts at index 10 and ends at 14, or at the last index
         ' if fewer remain.
         countStart = (currentPage - 1) * pageSize
-        If (countStart + pageSize) < allFolders.Length Then
+        If (countStart + pageSize) < allFormatFiles.Length Then
             countEnd = countStart + pageSize - 1
         Else
-            countEnd = allFolders.Length - 1
+            countEnd = allFormatFiles.Length - 1
         End If
         Dim count As Integer
 
         For count = countStart To countEnd
             Try
-                Dim value As String = allFolders(count)
+                Dim value As String = allFormatFiles(count)
                 Dim name As String = Path.GetFileName(value)
 
                 ' use panel to add additional formatting to page
-                Dim MrPanel As New Panel
+                Dim formatPanel As New Panel
                 Dim height, width As UInt32
                 width = Convert.ToUInt32(Session("Priview_Width"))
                 height = Convert.ToUInt32(Session("Priview_Height"))
                 ' With Auto_Preview "True" the panel sizes to its content, but the padding still
                 ' follows the preview size.
                 If Session("Auto_Preview") <> "True" Then
-                    MrPanel.Width = width
-                    MrPanel.Height = height
+                    formatPanel.Width = width
+                    formatPanel.Height = height
                 End If
                 ' Example: a height of 150 gives 7.5px top padding and a 15px line-height.
-                MrPanel.Style.Item("PADDING-TOP") = (Convert.ToUInt32(Session("Priview_Height")) / 20).ToString + "px"
-                MrPanel.Style.Item("line-height") = (Convert.ToUInt32(Session("Priview_Height")) / 10).ToString + "px"
-                MrPanel.Style.Item("PADDING-LEFT") = (Convert.ToUInt32(Session("Priview_Width")) / 20).ToString + "px"
-                MrPanel.Style.Item("PADDING-RIGHT") = (Convert.ToUInt32(Session("Priview_Width")) / 20).ToString + "px"
+                formatPanel.Style.Item("PADDING-TOP") = (Convert.ToUInt32(Session("Priview_Height")) / 20).ToString + "px"
+                formatPanel.Style.Item("line-height") = (Convert.ToUInt32(Session("Priview_Height")) / 10).ToString + "px"
+                formatPanel.Style.Item("PADDING-LEFT") = (Convert.ToUInt32(Session("Priview_Width")) / 20).ToString + "px"
+                formatPanel.Style.Item("PADDING-RIGHT") = (Convert.ToUInt32(Session("Priview_Width")) / 20).ToString + "px"
 
-                MrPanel.CssClass = "previewPanel"
-                MrPanel.BorderWidth = 1
-                MrPanel.BorderColor = Drawing.Color.Red
-                MrPanel.BackColor = Drawing.Color.Silver
-                MrPanel.Wrap = True
+                formatPanel.CssClass = "previewPanel"
+                formatPanel.BorderWidth = 1
+                formatPanel.BorderColor = Drawing.Color.Red
+                formatPanel.BackColor = Drawing.Color.Silver
+                formatPanel.Wrap = True
 
                 ' add printer icon to link
                 Dim iconLink As New HyperLink
@@ -114,27 +114,27 @@ Partial Class formatView
                     createFMTPreviewImage(value, newname, Session("IMGType"), destPath, FMTPreviewSize)
                 End If
                 iconLink.ImageUrl = "~/FormatImage/" & name.ToLower.Replace(".fmt", "." + Session("IMGType"))
-                MrPanel.Controls.Add(iconLink)
+                formatPanel.Controls.Add(iconLink)
 
-                MrPanel.Controls.Add(New LiteralControl("<br>"))
-                MrPanel.Controls.Add(New LiteralControl("<br>"))
+                formatPanel.Controls.Add(New LiteralControl("<br>"))
+                formatPanel.Controls.Add(New LiteralControl("<br>"))
 
                 ' add text to link
                 Dim myTextLink As New HyperLink
                 myTextLink.Text = name
                 myTextLink.NavigateUrl = "PrintLabel.aspx?FileName=" + Server.UrlEncode(value)
-                MrPanel.Controls.Add(myTextLink)
+                formatPanel.Controls.Add(myTextLink)
 
-                MrPanel.Controls.Add(New LiteralControl("<br>"))
-                Dim mylabel As New HtmlGenericControl("p")
-                Dim MyNewLabel As New LabelInfo(value)
-                mylabel.Style.Item("line-height") = "100%"
-                mylabel.Style.Item("font-family") = "Courier New, Courier, monospace"
-                mylabel.Style.Item("font-size") = "14px"
-                mylabel.InnerHtml = MyNewLabel.Description
-                MrPanel.Controls.Add(mylabel)
+                formatPanel.Controls.Add(New LiteralControl("<br>"))
+                Dim descriptionParagraph As New HtmlGenericControl("p")
+                Dim formatInfo As New LabelInfo(value)
+                descriptionParagraph.Style.Item("line-height") = "100%"
+                descriptionParagraph.Style.Item("font-family") = "Courier New, Courier, monospace"
+                descriptionParagraph.Style.Item("font-size") = "14px"
+                descriptionParagraph.InnerHtml = formatInfo.Description
+                formatPanel.Controls.Add(descriptionParagraph)
 
-                PlaceHolder1.Controls.Add(MrPanel)
+                PlaceHolder1.Controls.Add(formatPanel)
             Catch ex As Exception
                 ' A format that fails is left out, and the page goes on with the next one.
                 Response.Write(ex.Message)
@@ -142,15 +142,15 @@ Partial Class formatView
         Next
     End Sub
     Protected Sub buildFMTNameDropdownList()
-        Dim allFolders As String() = New String(1000) {}
+        Dim allFormatFiles As String() = New String(1000) {}
         Try
-            getFormatFilesFromDirectories(Session("allFolders"), allFolders)
+            getFormatFilesFromDirectories(Session("allFolders"), allFormatFiles)
         Catch ex As Exception
             Response.Write(ex.Message)
             Exit Sub
         End Try
         Dim value As String
-        For Each value In allFolders
+        For Each value In allFormatFiles
             DropDownList_Format.Items.Add(Path.GetFileName(value))
             ' The item text is the bare file name and the value is the full path, which the print
             ' button passes on.
@@ -189,11 +189,11 @@ Partial Class formatView
         Panel_Paging.Controls.AddAt(count, New LiteralControl("&nbsp"))
         count = count + 1
         For i As Integer = 1 To totalPages
-            Dim MrLink As New HyperLink
-            MrLink.Text = i.ToString
-            MrLink.ID = "HyperLink_" & MrLink.Text
-            MrLink.NavigateUrl = "formatView.aspx?Page=" & MrLink.Text
-            Panel_Paging.Controls.AddAt(count, MrLink)
+            Dim pageLink As New HyperLink
+            pageLink.Text = i.ToString
+            pageLink.ID = "HyperLink_" & pageLink.Text
+            pageLink.NavigateUrl = "formatView.aspx?Page=" & pageLink.Text
+            Panel_Paging.Controls.AddAt(count, pageLink)
             count = count + 1
             Panel_Paging.Controls.AddAt(count, New LiteralControl("&nbsp"))
             count = count + 1
@@ -202,7 +202,7 @@ Partial Class formatView
     End Sub
 
     Protected Function totalFormats() As Integer
-        Dim allFolders As String() = New String(1000) {}
+        Dim allFormatFiles As String() = New String(1000) {}
         Try
             Dim UserResourceDir As String = Session("UserResourceFolder")
             Dim systemResourceDir As String
@@ -224,13 +224,13 @@ Partial Class formatView
                     Session("allFolders") = UserResourceDir
                 End If
             End If
-            getFormatFilesFromDirectories(Session("allFolders"), allFolders)
+            getFormatFilesFromDirectories(Session("allFolders"), allFormatFiles)
         Catch ex As Exception
             Response.Write(ex.Message)
             totalFormats = 0
             Exit Function
         End Try
-        totalFormats = allFolders.Length
+        totalFormats = allFormatFiles.Length
     End Function
 
     Sub setupPreviousLink()
